@@ -52,7 +52,7 @@ Module Module_Magic画像
 
                     If 縮小する Then
                         If x0 <> 0 OrElse x1 <> 0 Then
-                            .Resize(x0, x1)
+                            .Resize(CUInt(x0), CUInt(x1))
                         End If
                     End If
 

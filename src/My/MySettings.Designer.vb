@@ -177,3 +177,16 @@ Namespace My
         End Property
     End Class
 End Namespace
+
+Namespace My
+
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute()>
+    Friend Module MySettingsProperty
+
+        Friend ReadOnly Property Settings() As Global.heicToJpg.My.MySettings
+            Get
+                Return Global.heicToJpg.My.MySettings.Default
+            End Get
+        End Property
+    End Module
+End Namespace
