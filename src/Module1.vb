@@ -46,7 +46,7 @@ Module Module1
 
     Public Sub ProcessStart(exePath As String)
         Try
-            Process.Start(exePath)
+            Process.Start(New ProcessStartInfo(exePath) With {.UseShellExecute = True})
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
