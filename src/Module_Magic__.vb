@@ -12,6 +12,8 @@ Module Module_Magic画像
                 ' whatever the source format.
                 Dim Stream As New System.IO.MemoryStream
                 imgs.Write(Stream, MagickFormat.Bmp)
+                ' Write leaves the position at the end; BitmapFrame reads from the current position.
+                Stream.Position = 0
                 Dim Frame As BitmapSource = BitmapFrame.Create(Stream, BitmapCreateOptions.None, BitmapCacheOption.OnLoad)
                 pic.Source = Frame
             End Using
