@@ -65,12 +65,14 @@ Public Class MainWindow
         If folder <> "" AndAlso Directory.Exists(folder) Then
             ' Mid is 1-based, so the +2 skips the separator and lands on the first character of
             ' the relative name. For example, folder "C:\a" (length 4) and file "C:\a\x.heic" give
-            ' Mid(file, 6) = "x.heic". This relies on the folder having no trailing separator.
-            Dim folderPathLen As Integer = folder.Length + 2
+            ' Mid(file, 6) = "x.heic". A trailing separator, as in the drive root "C:\", is trimmed
+            ' first.
+            Dim folderPathLen As Integer = folder.TrimEnd("\"c, "/"c).Length + 2
             Dim files As List(Of String) = GetFilesWithoutHiddenAttribute(folder)
             With listBox
                 .Items.Clear()
-                FilesList.Clear()
+                ' A new list, so a running 一括変換 keeps enumerating the one it started with.
+                FilesList = New List(Of String)
                 For Each file As String In files
                     Dim file2 As String = Mid(file, folderPathLen)
                     ' With any pattern set, every file it matches is listed. The extension filter
@@ -269,6 +271,8 @@ Public Class MainWindow
     Public Function GetVisibleDirectories(directoryPath As String) As List(Of String)
         Dim visibleDirectoryList As New List(Of String)
         Dim directoryInfo As New DirectoryInfo(directoryPath)
+        ' A typed path that does not exist has no subfolders to list.
+        If Not directoryInfo.Exists Then Return visibleDirectoryList
         Dim allDirectories As DirectoryInfo() = directoryInfo.GetDirectories()
 
         For Each dirInfo As DirectoryInfo In allDirectories
@@ -346,7 +350,7 @@ Public Class MainWindow
     End Sub
 
     Private Function 入力確認() As Boolean
-        If 対象フォルダ = "" Then
+        If 対象フォルダ = "" OrElse Not Directory.Exists(対象フォルダ) Then
             comboBox_対象フォルダ.Focus()
             Return False
         End If
@@ -396,8 +400,9 @@ Public Class MainWindow
         ' The Progress is created on the UI thread, so 進捗棒を更新する runs there even though Report is
         ' called from the worker.
         Dim progress = New Progress(Of Integer)(AddressOf 進捗棒を更新する)
-        ' 裏実行 runs on a worker thread and reads FilesList and the folder fields directly. Changing
-        ' them during a run changes what gets converted.
+        ' 裏実行 runs on a worker thread and reads FilesList and the folder fields directly. A refill
+        ' during a run makes a new FilesList, so the run keeps its own list; changing the folder
+        ' fields still changes where it reads and writes.
         Await Task.Run(Function() 裏実行(progress))
         Me.Cursor = Cursors.Arrow
 
@@ -410,8 +415,8 @@ Public Class MainWindow
 
         For Each subFolder As String In subFolders
             ' Maps each source subfolder onto the output folder by swapping the source prefix in
-            ' its path.
-            Dim newFolderPath As String = Replace(subFolder, 対象フォルダ, 実際の出力フォルダ)
+            ' its path, less any trailing separator, as ListBoxFill does.
+            Dim newFolderPath As String = Replace(subFolder, 対象フォルダ.TrimEnd("\"c, "/"c), 実際の出力フォルダ)
             Directory.CreateDirectory(newFolderPath)
         Next
     End Sub
@@ -439,10 +444,10 @@ Public Class MainWindow
 
     Private Sub エラー時にファイルコピー(対象画像path As String, fileName As String)
         ' The copy happens only for the "*.*" pattern, so files that fail to convert are carried
-        ' over unchanged. File.Copy without overwrite throws if the target already exists.
+        ' over unchanged. A copy left by an earlier run is overwritten.
         If 対象画像種別 = "*.*" Then
             Dim outPath As String = Path.Combine(実際の出力フォルダ, fileName)
-            File.Copy(対象画像path, outPath)
+            File.Copy(対象画像path, outPath, True)
         End If
     End Sub
 

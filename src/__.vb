@@ -92,7 +92,8 @@ End Function
 
 Public Sub 設定comboList(cb As ComboBox)
     Dim folderPath = 設定foldePath()
-    ' The settings folder must exist, and GetFiles throws until the first save creates it.
+    ' Until the first save creates the settings folder there are no presets to list.
+    If IO.Directory.Exists(folderPath) = False Then Exit Sub
     Dim files = IO.Directory.GetFiles(設定foldePath, "*.utf8")
     cb.Items.Clear()
     For Each f As String In files
