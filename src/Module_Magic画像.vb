@@ -6,16 +6,15 @@ Module Module_Magic画像
 
     Public Sub MagicBitmap(ByVal fileName As String, ByVal pic As System.Windows.Controls.Image)
         Try
-            Using imgs As New MagickImage(fileName)
+            Using img As New MagickImage(fileName)
 
                 ' The image is re-encoded as BMP in memory so BitmapFrame only has to decode BMP,
                 ' whatever the source format.
                 Dim Stream As New System.IO.MemoryStream
-                imgs.Write(Stream, MagickFormat.Bmp)
+                img.Write(Stream, MagickFormat.Bmp)
                 ' Write leaves the position at the end; BitmapFrame reads from the current position.
                 Stream.Position = 0
-                Dim Frame As BitmapSource = BitmapFrame.Create(Stream, BitmapCreateOptions.None, BitmapCacheOption.OnLoad)
-                pic.Source = Frame
+                pic.Source = BitmapFrame.Create(Stream, BitmapCreateOptions.None, BitmapCacheOption.OnLoad)
             End Using
         Catch ex As Exception
             ' A failed read clears the preview instead of throwing.
@@ -26,13 +25,13 @@ Module Module_Magic画像
     Public Function Magick画像ファイル作成(対象画像path As String, 作成画像path As String) As Boolean
         ' A 0 leaves that side free and Resize keeps the aspect ratio. For example, 縦幅指定 with ピクセル
         ' 600 gives Resize(0, 600): height 600, width proportional.
-        Dim x0 As Integer = 0
-        Dim x1 As Integer = 0
+        Dim 横幅 As Integer = 0
+        Dim 縦幅 As Integer = 0
         Select Case 縮小方式
             Case "縦幅指定"
-                x1 = ピクセル
+                縦幅 = ピクセル
             Case "横幅指定"
-                x0 = ピクセル
+                横幅 = ピクセル
         End Select
         If Not IO.File.Exists(対象画像path) Then
             Return False
@@ -53,8 +52,8 @@ Module Module_Magic画像
                     End If
 
                     If 縮小する Then
-                        If x0 <> 0 OrElse x1 <> 0 Then
-                            .Resize(CUInt(x0), CUInt(x1))
+                        If 横幅 <> 0 OrElse 縦幅 <> 0 Then
+                            .Resize(CUInt(横幅), CUInt(縦幅))
                         End If
                     End If
 
