@@ -74,12 +74,12 @@ Public Class MainWindow
                 ' A new list, so a running 一括変換 keeps enumerating the one it started with.
                 FilesList = New List(Of String)
                 For Each file As String In files
-                    Dim file2 As String = Mid(file, folderPathLen)
+                    Dim relativePath As String = Mid(file, folderPathLen)
                     ' With any pattern set, every file it matches is listed. The extension filter
                     ' applies only when the pattern is empty.
-                    If 対象画像種別 <> "" OrElse Is画像拡張子(Path.GetExtension(file2)) Then
-                        .Items.Add(file2)
-                        FilesList.Add(file2)
+                    If 対象画像種別 <> "" OrElse Is画像拡張子(Path.GetExtension(relativePath)) Then
+                        .Items.Add(relativePath)
+                        FilesList.Add(relativePath)
                     End If
                 Next
             End With
@@ -237,10 +237,9 @@ Public Class MainWindow
             Exit Sub
         End If
 
-        Dim ParentDirectory As String = Path.GetDirectoryName(targetFolder)
+        Dim pDir As String = Path.GetDirectoryName(targetFolder)
         Dim folderList As List(Of String) = GetVisibleDirectories(targetFolder)
 
-        Dim pDir As String = ParentDirectory
         Dim pDirList As New List(Of String)
         ' In VB, Nothing = "" is True, so the loop also stops at a root, where GetDirectoryName
         ' returns Nothing.
@@ -374,7 +373,7 @@ Public Class MainWindow
         実際の出力フォルダ = folder
     End Sub
 
-    Private Function Get作成画像path(対象画像file) As String
+    Private Function Get作成画像path(対象画像file As String) As String
         ' The extension comes from 作成画像種別. For example, "x.heic" with ".webp" becomes "x.webp".
         Return Path.ChangeExtension(Path.Combine(実際の出力フォルダ, 対象画像file), 作成画像種別)
     End Function
@@ -580,7 +579,7 @@ Public Class MainWindow
     End Sub
 
     Public Function GetDragDropFile(e As System.Windows.DragEventArgs) As String
-        Dim files() As String = CType(e.Data.GetData("FileDrop", False), String())
+        Dim files() As String = CType(e.Data.GetData(DataFormats.FileDrop, False), String())
         If files.Length > 0 Then
             Return files(0)
         Else
