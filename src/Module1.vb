@@ -7,7 +7,7 @@ Imports System.Windows.Forms
 
 Module Module1
 
-    Public カーソル位置保存 As Object = New Cカーソル位置保存
+    Public カーソル位置保存 As New Cカーソル位置保存
     Class Cカーソル位置保存
         Private cursorPosition As Point
         Public Sub 記憶()
