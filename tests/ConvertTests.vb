@@ -3,7 +3,7 @@ Imports ImageMagick
 Imports Xunit
 
 ''' <summary>
-''' Jobs 5 and 6 (変換, 一括変換) both end in Magick画像ファイル作成, which reads the Module設定 fields.
+''' 変換 and 一括変換 both end in Magick画像ファイル作成, which reads the Module設定 fields.
 ''' </summary>
 Public Class ConvertTests
     Implements IDisposable
