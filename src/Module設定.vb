@@ -19,8 +19,7 @@ Public 縮小方式 As String
 Public ピクセル As Integer
 Public Const 設定folderName = "settings"
 Public Function 設定foldePath() As String
-    Dim 設定path = IO.Path.Combine(My.Application.Info.DirectoryPath, 設定folderName)
-    Return 設定path
+    Return IO.Path.Combine(My.Application.Info.DirectoryPath, 設定folderName)
 End Function
 
 Public Sub 設定load()
@@ -94,7 +93,7 @@ Public Sub 設定comboList(cb As ComboBox)
     Dim folderPath = 設定foldePath()
     ' Until the first save creates the settings folder there are no presets to list.
     If IO.Directory.Exists(folderPath) = False Then Exit Sub
-    Dim files = IO.Directory.GetFiles(設定foldePath, "*.utf8")
+    Dim files = IO.Directory.GetFiles(folderPath, "*.utf8")
     cb.Items.Clear()
     For Each f As String In files
         cb.Items.Add(IO.Path.GetFileNameWithoutExtension(f))
